@@ -41,6 +41,7 @@ Public Module GeneralOperations
         End If
         If GameMapObject Is Nothing Then
             GameMapObject = New GameMapClass
+            GameMapObject.CreateBrickShapes()
         End If
         If GameStatusObject Is Nothing Then
             GameStatusObject = New GameStatusClass
