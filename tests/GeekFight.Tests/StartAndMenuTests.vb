@@ -1,0 +1,71 @@
+Imports AgateLib.InputLib
+Imports NUnit.Framework
+
+Public Class StartAndMenuTests
+    Inherits GameTest
+
+    <Test>
+    Public Sub TheChosenModeOpensAGameWindowOfThatSize()
+        Dim Start As New MainForm
+        Start.Show()
+        Start.ModesList.SelectedItem = "800x600 Fullscreen"
+        Start.WindowedCheckBox.Checked = True
+        Dim WindowSize As Drawing.Size
+        Every(300, Function()
+                       WindowSize = Application.OpenForms.Cast(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).ClientSize
+                       Keyboard.Keys(KeyCode.Escape) = True
+                       Return False
+                   End Function)
+        Start.PlayButton.PerformClick()
+        Assert.AreEqual(New Drawing.Size(800, 600), WindowSize)
+        Assert.IsTrue(Start.IsDisposed, "ESC on the welcome screen ends the program")
+    End Sub
+
+    <Test>
+    Public Sub TheWelcomeScreenPlaysTheMapChosenWithDownAndEnter()
+        Dim Listed As List(Of String) = IO.Directory.GetFiles(IO.Path.Combine(Application.StartupPath, "maps")).Where(Function(File) File.EndsWith(".map")).ToList()
+        Dim Played As String = Nothing
+        Dim Steps As New Queue(Of System.Action)({
+            Sub() Keyboard.Keys(KeyCode.Down) = True,
+            Sub() Keyboard.Keys(KeyCode.Enter) = True,
+            Sub()
+                Played = GameMapObject.GameMapWidthDiv16 & "x" & GameMapObject.GameMapHeightDiv16
+                Keyboard.Keys(KeyCode.Escape) = True
+            End Sub,
+            Sub() Keyboard.Keys(KeyCode.Escape) = True})
+        Every(400, Function()
+                       Steps.Dequeue()()
+                       Return Steps.Count > 0
+                   End Function)
+        Assert.AreEqual("End", RenderWelcomeScreen())
+        Dim Expected As New GameMapClass
+        Using File As IO.FileStream = IO.File.OpenRead(Listed(1))
+            Expected.GameMapWidthDiv16 = File.ReadByte() + File.ReadByte() * 256
+            Expected.GameMapHeightDiv16 = File.ReadByte() + File.ReadByte() * 256
+        End Using
+        Assert.AreEqual(Expected.GameMapWidthDiv16 & "x" & Expected.GameMapHeightDiv16, Played)
+    End Sub
+
+    <Test>
+    Public Sub TheAdventureGoesOnThroughLoadActionsAndBackToTheWelcomeScreen()
+        Dim Seen As New List(Of String)
+        Keyboard.Keys(KeyCode.D1) = True
+        Every(300, Function()
+                       Keyboard.Keys(KeyCode.D1) = False
+                       If Seen.Count = 2 Then
+                           Keyboard.Keys(KeyCode.Escape) = True
+                           Return True
+                       End If
+                       Dim Hero As Hero = GameCreaturesObject.UserCharacter1
+                       If GameCreaturesObject.ActionList.Count > 0 AndAlso Hero IsNot Nothing AndAlso Not Hero.IsInDemoMode Then
+                           Dim Goal As Action = CType(GameCreaturesObject.ActionList(0), Action)
+                           If Seen.LastOrDefault() <> Goal.ActionType Then Seen.Add(Goal.ActionType)
+                           Hero.MapX = Goal.MapX
+                           Hero.MapY = Goal.MapY
+                       End If
+                       Return True
+                   End Function)
+        Assert.AreEqual("End", RenderWelcomeScreen())
+        Assert.AreEqual({"load" & vbLf & "Advanture - jungle 2", "You escaped the jungle!" & vbLf & "The end"}, Seen.ToArray())
+    End Sub
+End Class
