@@ -2188,6 +2188,12 @@ Public Module GeneralOperations
                 SaveDialog.Filter = "*.map|*.map"
                 If SaveDialog.ShowDialog = DialogResult.OK = True Then
                     GameMapObject.LoadMap(SaveDialog.FileName, False)
+                    ' The editor draws both characters, so one the map lacks comes back unplaced,
+                    ' and neither blinks.
+                    If GameCreaturesObject.UserCharacter1 Is Nothing Then GameCreaturesObject.UserCharacter1 = New Hero With {.IsRendered = False}
+                    If GameCreaturesObject.UserCharacter2 Is Nothing Then GameCreaturesObject.UserCharacter2 = New Heroine With {.IsRendered = False}
+                    GameCreaturesObject.UserCharacter1.Unaffected = 0
+                    GameCreaturesObject.UserCharacter2.Unaffected = 0
                 End If
 
             End If
