@@ -1954,7 +1954,7 @@ Public Module GeneralOperations
             End If
             If ClickedItem = "factory arm wheel v2" Then
 
-                GameMapObject.GameMap(RowNum, ColNum) = MapBlockType.ArmRoboWheel2
+                GameMapObject.GameMap(RowNum, ColNum) = MapBlockType.ArmRoboWheelV2
 
             End If
 

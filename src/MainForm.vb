@@ -24,12 +24,14 @@ Public Class MainForm
 
     ''' <summary>
     ''' The editor starts on an empty map with no hero placed; 128 by 48 tiles leave room for its
-    ''' random map, which needs at least 21 by 20.
+    ''' random map, which needs at least 21 by 20. It ends the program itself on ESC, and returns
+    ''' only when its window is closed.
     ''' </summary>
     Private Sub EditorButton_Click(sender As Object, e As EventArgs) Handles EditorButton.Click
         OpenGameWindow()
         GameCreaturesObject.ClearAll()
         GameMapObject.CreateEmptyMap(128, 48)
         RenderingMapSub()
+        Close()
     End Sub
 End Class

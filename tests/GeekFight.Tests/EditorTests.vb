@@ -5,7 +5,7 @@ Public Class EditorTests
     Inherits GameTest
 
     <Test>
-    Public Sub TheEditorPlacesTheHeroAndNamedObjectsAndACancelledDialogPlacesNothing()
+    Public Sub TheEditorPlacesTilesTheHeroAndNamedObjectsAndACancelledDialogPlacesNothing()
         Dim Start As New MainForm
         Start.Show()
         Start.WindowedCheckBox.Checked = True
@@ -25,6 +25,11 @@ Public Class EditorTests
                               End Sub),
             Function() Press(KeyCode.D4),
             Function() Answer(Sub(Dialog) Dialog.Cancel_Button.PerformClick()),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.H),
             Function()
                 Application.OpenForms.OfType(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
                 Return True
@@ -34,7 +39,7 @@ Public Class EditorTests
                        Return Steps.Count > 0
                    End Function)
         Start.EditorButton.PerformClick()
-        Start.Close()
+        Assert.IsTrue(Start.IsDisposed, "closing the editor's window ends the program")
 
         Dim Hero As Hero = GameCreaturesObject.UserCharacter1
         Assert.IsTrue(Hero.IsRendered)
@@ -43,6 +48,7 @@ Public Class EditorTests
         Assert.AreEqual("two" & vbLf & "lines", Placed.Message)
         Assert.AreEqual({56, 64}, {Placed.MapX, Placed.MapY})
         Assert.AreEqual(1, GameCreaturesObject.AllCreatureList.Count, "the cancelled action is not placed")
+        Assert.AreEqual(MapBlockType.ArmRoboWheelV2, GameMapObject.GameMap(3, 2), "factory tiles, H: the vertical wheel arm 2")
     End Sub
 
     Private Shared Function Press(key As KeyCode) As Boolean

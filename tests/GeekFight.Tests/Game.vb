@@ -76,6 +76,20 @@ Public MustInherit Class GameTest
         Return RenderingSub()
     End Function
 
+    ''' <summary>Plays the map with the keys held until the condition holds, ten seconds at most.</summary>
+    Protected Shared Function PlayUntil(condition As Func(Of Boolean), ParamArray keys As KeyCode()) As String
+        For Each Key As KeyCode In keys
+            Keyboard.Keys(Key) = True
+        Next
+        Dim Waited As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Every(50, Function()
+                      If Not condition() AndAlso Waited.ElapsedMilliseconds < 10000 Then Return True
+                      Keyboard.Keys(KeyCode.Escape) = True
+                      Return False
+                  End Function)
+        Return RenderingSub()
+    End Function
+
     ''' <summary>
     ''' Runs a step every interval from inside the game loops, which let the window handle its
     ''' events each frame, until the step returns False.

@@ -59,6 +59,17 @@ Public Class MapFileTests
         Assert.AreEqual({Find(Of WolfmanEnemy)()}, Loaded.EnemyList)
     End Sub
 
+    <Test>
+    Public Sub AJpgAndAnMp3BesideAMapBecomeItsScrollingWallpaperAndMusic()
+        GameMapObject.LoadMap(Application.StartupPath & "\maps\Mechanisms.map", False)
+        Assert.IsTrue(GameMapObject.Wallpaper.UseWallpaper)
+        Assert.AreEqual((1600 - GameDisplayObject.MyDisplayWidth) / GameMapObject.GameMapActualWidth, GameMapObject.Wallpaper.WallpaperXRatio, 0.0001)
+        Assert.IsTrue(GameMapObject.MapMusic.Playing)
+        GameMapObject.LoadMap(Application.StartupPath & "\maps\Enemies.map", False)
+        Assert.IsFalse(GameMapObject.Wallpaper.UseWallpaper)
+        Assert.IsNull(GameMapObject.MapMusic)
+    End Sub
+
     Private Shared Function Find(Of T As BaseCreature)() As T
         Return GameCreaturesObject.AllCreatureList.OfType(Of T).Single()
     End Function

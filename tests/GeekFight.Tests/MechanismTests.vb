@@ -60,21 +60,25 @@ Public Class MechanismTests
     End Sub
 
     <Test>
-    Public Sub TheArrowButtonFiresItsSourcesOncePerPressAndArrowsKillEnemies()
+    Public Sub TheArrowButtonFiresItsSourcesOncePerPressAndArrowsHurt()
         NewMap()
+        Dim Hero As Hero = GameCreaturesObject.UserCharacter1
         Dim Source As ArrowSource = Place(New ArrowSource(ArrowSource.ArrowSourceType.ArrowSourceRight) With {.ObjectName = "trap"}, 200, Floor - 8)
+        Place(New ArrowSource(ArrowSource.ArrowSourceType.ArrowSourceLeft) With {.ObjectName = "trap"}, 360, Floor - 8)
         Place(New ArrowSource(ArrowSource.ArrowSourceType.ArrowSourceUp) With {.ObjectName = "elsewhere"}, 300, Floor - 8)
         Place(New ArrowButton With {.ObjectToAffact = "trap"}, 100, Floor)
-        Dim Target As StupidEnemy = Place(New StupidEnemy, 500, Floor)
+        Dim Target As SpiderEnemy = Place(New SpiderEnemy, 500, Floor)
         GameCreaturesObject.FillListsWithCorrectTypeOfCreature()
         PlayFrame()
-        Assert.AreEqual(1, GameCreaturesObject.ArrowList.Count)
+        Assert.AreEqual(2, GameCreaturesObject.ArrowList.Count)
         Dim Shot As Arrow = GameCreaturesObject.ArrowList(0)
         Assert.AreEqual(Source.MapX + 32, Shot.MapX)
         Assert.Greater(Shot.AccX, 0)
-        PlayFor(2500)
-        Assert.IsTrue(GameCreaturesObject.ArrowList.All(Function(Other) Other Is Shot), "no new arrow while the button stays down")
+        Dim Shots As New List(Of Arrow)(GameCreaturesObject.ArrowList)
+        PlayUntil(Function() Not GameCreaturesObject.EnemyList.Contains(Target) AndAlso Hero.CurrentHP < 100)
+        Assert.IsTrue(GameCreaturesObject.ArrowList.All(AddressOf Shots.Contains), "no new arrow while the button stays down")
         Assert.IsFalse(GameCreaturesObject.EnemyList.Contains(Target))
+        Assert.AreEqual(90, Hero.CurrentHP, "an arrow costs the hero 10 HP")
     End Sub
 
     <Test>
@@ -85,7 +89,7 @@ Public Class MechanismTests
         GameCreaturesObject.FillListsWithCorrectTypeOfCreature()
         PlayFrame()
         Assert.IsTrue(Generator.GenerateRobot)
-        PlayFor(1000)
+        PlayUntil(Function() GameCreaturesObject.EnemyList.Count > 0)
         Assert.IsFalse(Generator.GenerateRobot)
         Dim Robot As RobotEnemy = GameCreaturesObject.EnemyList.OfType(Of RobotEnemy).Single()
         Assert.IsTrue(GameCreaturesObject.AllCreatureList.Contains(Robot))

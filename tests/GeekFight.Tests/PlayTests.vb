@@ -94,7 +94,7 @@ Public Class PlayTests
         Dim Spider As SpiderEnemy = Place(New SpiderEnemy, 330, Floor)
         Dim Spark As ElectricityEnemy = Place(New ElectricityEnemy, 338, Floor)
         GameCreaturesObject.FillListsWithCorrectTypeOfCreature()
-        PlayFor(2500, KeyCode.Space)
+        PlayUntil(Function() Not GameCreaturesObject.EnemyList.Contains(Spider), KeyCode.Space)
         Assert.IsFalse(GameCreaturesObject.EnemyList.Contains(Spider))
         Assert.IsFalse(GameCreaturesObject.AllCreatureList.Contains(Spider))
         Assert.IsTrue(GameCreaturesObject.EnemyList.Contains(Spark), "electricity is not harmed by explosions")
@@ -107,55 +107,74 @@ Public Class PlayTests
         GameMapObject.GameMap(6, 20) = MapBlockType.BreakableBrick
         PlayFor(200, KeyCode.D6, KeyCode.Space)
         Assert.IsTrue(Hero.IsUsingAxe)
-        PlayFor(3300)
+        PlayUntil(Function() Not Hero.IsUsingAxe)
         Assert.AreEqual(MapBlockType.EmptyBlock, GameMapObject.GameMap(6, 20))
     End Sub
 
     <Test>
-    Public Sub TheHeroineFollowsOnceTheHeroMeetsHerAnd3HandsControlOver()
+    Public Sub TheHeroineFollowsOnceTheHeroMeetsHer5MakesHerWaitAnd3HandsControlOver()
         Dim Hero As Hero = NewMap()
         Dim Heroine As New Heroine With {.MapX = 140, .MapY = Floor}
         GameCreaturesObject.UserCharacter2 = Heroine
-        Dim FollowMode, ModeAfter3 As CreatureControlModeEnum
+        Dim Modes As New List(Of CreatureControlModeEnum)
         Dim FollowX, HeroineX, HeroX As Single
-        Dim Steps As New Queue(Of System.Action)({
-            Sub()
-                FollowMode = Heroine.ControlMode
+        Dim Steps As New Queue(Of Func(Of Boolean))({
+            Function()
+                If Hero.MapX < 500 Then Return False
+                Modes.Add(Heroine.ControlMode)
                 FollowX = Heroine.MapX
                 Keyboard.Keys(KeyCode.Right) = False
+                Keyboard.Keys(KeyCode.D5) = True
+                Return True
+            End Function,
+            Function()
+                Modes.Add(Heroine.ControlMode)
+                Keyboard.Keys(KeyCode.D5) = False
                 Keyboard.Keys(KeyCode.D3) = True
-            End Sub,
-            Sub()
-                ModeAfter3 = Heroine.ControlMode
+                Return True
+            End Function,
+            Function()
+                Modes.Add(Heroine.ControlMode)
                 HeroineX = Heroine.MapX
                 HeroX = Hero.MapX
                 Keyboard.Keys(KeyCode.D3) = False
                 Keyboard.Keys(KeyCode.Left) = True
-            End Sub,
-            Sub() Keyboard.Keys(KeyCode.Escape) = True})
+                Return True
+            End Function,
+            Function()
+                Keyboard.Keys(KeyCode.Escape) = True
+                Return True
+            End Function})
         Keyboard.Keys(KeyCode.Right) = True
-        Every(2500, Function()
-                        Steps.Dequeue()()
-                        Return Steps.Count > 0
-                    End Function)
+        Every(300, Function()
+                       If Steps.Peek()() Then Steps.Dequeue()
+                       Return Steps.Count > 0
+                   End Function)
         RenderingSub()
-        Assert.AreEqual(CreatureControlModeEnum.ControlModeFollowPlayer, FollowMode)
+        Assert.AreEqual({CreatureControlModeEnum.ControlModeFollowPlayer, CreatureControlModeEnum.ControlModeWaitForPlayer, CreatureControlModeEnum.ControlModePlayer}, Modes)
         Assert.Greater(FollowX, 150, "she walks after the hero")
-        Assert.AreEqual(CreatureControlModeEnum.ControlModePlayer, ModeAfter3)
         Assert.AreEqual(CreatureControlModeEnum.ControlModeSwithchedToPlayer, Hero.ControlMode)
         Assert.Less(Heroine.MapX, HeroineX, "the keys move her now")
         Assert.AreEqual(HeroX, Hero.MapX)
     End Sub
 
     <Test>
-    Public Sub TheHeroBoardsTheHovercraftAndRidesIt()
+    Public Sub TheHeroBoardsTheHovercraftRidesItOnWaterAndLeavesWithSpace()
         Dim Hero As Hero = NewMap()
+        For X As Integer = 4 To 55
+            GameMapObject.GameMap(X, 20) = MapBlockType.WaterBlock
+        Next
+        Hero.MapY = Floor + 16
         Dim Craft As HoverCraft = Place(New HoverCraft, 110, Floor)
         GameCreaturesObject.FillListsWithCorrectTypeOfCreature()
         PlayFrame()
         Assert.IsTrue(Hero.IsUsingSpaceCraft)
-        PlayFor(500, KeyCode.Right)
+        PlayUntil(Function() Craft.MapX > 140, KeyCode.Right)
         Assert.Greater(Craft.MapX, 140)
         Assert.AreEqual(Craft.MapX, Hero.MapX)
+        PlayFrame()
+        PlayFrame(KeyCode.Space)
+        Assert.IsFalse(Hero.IsUsingSpaceCraft, "space leaves the craft")
+        Assert.Less(Hero.MapY, Craft.MapY - Craft.CreatureHeight)
     End Sub
 End Class
