@@ -5,7 +5,9 @@ Public Class EditorTests
     Inherits GameTest
 
     <Test>
-    Public Sub TheEditorPlacesTilesTheHeroAndNamedObjectsAndACancelledDialogPlacesNothing()
+    Public Sub TheEditorPlacesTilesTheHeroAndNamedObjectsSavesAndLoadsTheMap()
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "editor test.map")
+        IO.File.Delete(FileName)
         Dim Start As New MainForm
         Start.Show()
         Start.WindowedCheckBox.Checked = True
@@ -30,6 +32,16 @@ Public Class EditorTests
             Function() Press(KeyCode.D1),
             Function() Press(KeyCode.D1),
             Function() Press(KeyCode.H),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.D1),
+            Function() Press(KeyCode.D3),
+            Function() AnswerFileDialog("Save As", "Save", FileName),
+            Function()
+                GameCreaturesObject.AllCreatureList.Clear()
+                Return Press(KeyCode.D4)
+            End Function,
+            Function() AnswerFileDialog("Open", "Open", FileName),
+            Function() Press(KeyCode.Right),
             Function()
                 Application.OpenForms.OfType(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
                 Return True
@@ -49,7 +61,29 @@ Public Class EditorTests
         Assert.AreEqual({56, 64}, {Placed.MapX, Placed.MapY})
         Assert.AreEqual(1, GameCreaturesObject.AllCreatureList.Count, "the cancelled action is not placed")
         Assert.AreEqual(MapBlockType.ArmRoboWheelV2, GameMapObject.GameMap(3, 2), "factory tiles, H: the vertical wheel arm 2")
+        Assert.IsTrue(IO.File.Exists(FileName))
+        Assert.IsFalse(GameCreaturesObject.UserCharacter2.IsRendered, "the loaded map has no heroine")
+        Assert.AreEqual(64, GameDisplayObject.EyeX, "the editor goes on after loading")
     End Sub
+
+    ''' <summary>Types the file name into the file dialog and presses its button.</summary>
+    Private Shared Function AnswerFileDialog(title As String, button As String, fileName As String) As Boolean
+        Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(Window) Window.Text = title)
+        If Dialog Is Nothing Then Return False
+        Dim Parts As List(Of Control) = AllControls(Dialog)
+        Parts.OfType(Of ComboBox).First(Function(Box) Box.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+        Parts.OfType(Of Button).First(Function(Part) Part.Text = button).PerformClick()
+        Return True
+    End Function
+
+    Private Shared Function AllControls(parent As Control) As List(Of Control)
+        Dim Found As New List(Of Control)
+        For Each Child As Control In parent.Controls
+            Found.Add(Child)
+            Found.AddRange(AllControls(Child))
+        Next
+        Return Found
+    End Function
 
     Private Shared Function Press(key As KeyCode) As Boolean
         GameInputObject.ResetAllKeyboardKeyState()
