@@ -2,10 +2,10 @@
 ' System.Drawing ones.
 Namespace Geometry
     Public Structure Color
-        Public A As Byte
-        Public R As Byte
-        Public G As Byte
-        Public B As Byte
+        Friend A As Byte
+        Friend R As Byte
+        Friend G As Byte
+        Friend B As Byte
 
         Public Shared Function FromArgb(a As Integer, r As Integer, g As Integer, b As Integer) As Color
             Return New Color With {.A = CByte(a), .R = CByte(r), .G = CByte(g), .B = CByte(b)}
@@ -28,8 +28,8 @@ Namespace Geometry
     End Structure
 
     Public Structure Point
-        Public X As Integer
-        Public Y As Integer
+        Friend X As Integer
+        Friend Y As Integer
 
         Public Sub New(x As Integer, y As Integer)
             Me.X = x
@@ -38,8 +38,8 @@ Namespace Geometry
     End Structure
 
     Public Structure Size
-        Public Width As Integer
-        Public Height As Integer
+        Friend Width As Integer
+        Friend Height As Integer
 
         Public Sub New(width As Integer, height As Integer)
             Me.Width = width
@@ -48,10 +48,10 @@ Namespace Geometry
     End Structure
 
     Public Structure Rectangle
-        Public X As Integer
-        Public Y As Integer
-        Public Width As Integer
-        Public Height As Integer
+        Friend X As Integer
+        Friend Y As Integer
+        Friend Width As Integer
+        Friend Height As Integer
 
         Public Sub New(x As Integer, y As Integer, width As Integer, height As Integer)
             Me.X = x
@@ -63,7 +63,7 @@ Namespace Geometry
 
     ''' <summary>Four corner colours, blended across a filled rectangle.</summary>
     Public Class Gradient
-        Public TopLeft, TopRight, BottomLeft, BottomRight As Color
+        Friend TopLeft, TopRight, BottomLeft, BottomRight As Color
 
         Public Sub New(topLeft As Color, topRight As Color, bottomLeft As Color, bottomRight As Color)
             Me.TopLeft = topLeft
