@@ -26,7 +26,9 @@ Public Class MapFileTests
             New ArrowButton With {.ObjectToAffact = "s1"},
             New RobotGenerator With {.ObjectName = "r1", .RobotName = "xyz"},
             New AlarmTrigger With {.ObjectToAffact = "r1"},
-            New WolfmanEnemy}
+            New StupidEnemy, New PresistantEnemy, New MonkeyEnemy, New SpiderEnemy, New WolfmanEnemy, New BatEnemy,
+            New RobotEnemy, New Robot2Enemy, New Robot3Enemy, New FlyingRobotEnemy, New FlyingRobot2Enemy,
+            New FlyingRobot3Enemy, New ElectricityEnemy, New Smoke, New HoverCraft}
         For Each Creature As BaseCreature In Saved
             Creature.MapX = 104 + Saved.IndexOf(Creature) * 16
             Creature.MapY = 200 + Saved.IndexOf(Creature)
@@ -56,7 +58,9 @@ Public Class MapFileTests
         Assert.AreEqual(ArrowSource.ArrowSourceType.ArrowSourceLeft, Find(Of ArrowSource)().ArrowSourceDirection)
         Assert.AreEqual({Find(Of RobotGenerator)()}, Find(Of AlarmTrigger)().ObjectsToAffact)
         Assert.AreSame(Find(Of Teleport)(), Loaded.GetTeleportByName("t1"))
-        Assert.AreEqual({Find(Of WolfmanEnemy)()}, Loaded.EnemyList)
+        Assert.AreEqual(13, Loaded.EnemyList.Count)
+        Assert.AreEqual({Find(Of Smoke)()}, Loaded.EffectsList)
+        Assert.AreEqual({Find(Of HoverCraft)()}, Loaded.AirCraftList)
     End Sub
 
     <Test>
