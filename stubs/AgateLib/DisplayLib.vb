@@ -203,10 +203,7 @@ Namespace DisplayLib
             End Get
         End Property
 
-        Public Property DisplaySize As Geometry.Size
-            Get
-                Return New Geometry.Size(Scaled.Width, Scaled.Height)
-            End Get
+        Public WriteOnly Property DisplaySize As Geometry.Size
             Set(value As Geometry.Size)
                 Scaled = New Bitmap(Image, value.Width, value.Height)
             End Set

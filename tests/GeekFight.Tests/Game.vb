@@ -66,14 +66,8 @@ Public MustInherit Class GameTest
 
     ''' <summary>Plays the map with the keys held until ESC goes down after the given time.</summary>
     Protected Shared Function PlayFor(milliseconds As Integer, ParamArray keys As KeyCode()) As String
-        For Each Key As KeyCode In keys
-            Keyboard.Keys(Key) = True
-        Next
-        Every(milliseconds, Function()
-                                Keyboard.Keys(KeyCode.Escape) = True
-                                Return False
-                            End Function)
-        Return RenderingSub()
+        Dim Waited As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+        Return PlayUntil(Function() Waited.ElapsedMilliseconds >= milliseconds, keys)
     End Function
 
     ''' <summary>Plays the map with the keys held until the condition holds, ten seconds at most.</summary>
