@@ -95,7 +95,8 @@ Public Module GeneralOperations
     'This function renders the opening screen of the game
     Public Function RenderWelcomeScreen() As String
         ' Each pass reloads the opening map and the map list, so maps added while the game runs
-        ' appear after returning from play. The loop ends only through the ESC return.
+        ' appear after returning from play. The loop ends through the ESC return or when the game
+        ' window is closed.
         Do
             Dim MapFileList() As String
             Dim MapFile As String
@@ -358,7 +359,7 @@ Public Module GeneralOperations
                             'go back to the welcome screen
                         ElseIf Result = "DEAD" Then
                             'do nothing... go back to the welcome screen
-                        Else
+                        ElseIf Result IsNot Nothing Then
                             ' ToCharArray turns the separator string into the set {CR, LF}, and
                             ' RemoveEmptyEntries drops the gaps, so "load" & vbLf & "jungle2"
                             ' splits into {"load", "jungle2"}. opt(0) is the command word and
@@ -407,7 +408,7 @@ Public Module GeneralOperations
                             'go back to the welcome screen
                         ElseIf Result = "DEAD" Then
                             'do nothing... go back to the welcome screen
-                        Else
+                        ElseIf Result IsNot Nothing Then
                             Dim opt() As String = Result.Split((vbCr & vbCr & vbLf).ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                             If opt(0) = "load" Then
                                 Res = True
@@ -432,7 +433,9 @@ Public Module GeneralOperations
                     Exit While
                 End If
             End While
-        Loop
+        Loop Until GameDisplayObject.GameWindow.IsClosed
+        Setup.Dispose()
+        Return "End"
     End Function
 
 

@@ -22,6 +22,22 @@ Public Class StartAndMenuTests
     End Sub
 
     <Test>
+    Public Sub ClosingTheGameWindowDuringPlayEndsTheProgram()
+        Dim Start As New MainForm
+        Start.Show()
+        Start.WindowedCheckBox.Checked = True
+        Every(300, Function()
+                       Keyboard.Keys(KeyCode.Enter) = True
+                       If GameCreaturesObject.UserCharacter1.IsInDemoMode Then Return True
+                       Application.OpenForms.Cast(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
+                       Return False
+                   End Function)
+        Start.PlayButton.PerformClick()
+        Assert.IsTrue(GameDisplayObject.GameWindow.IsClosed)
+        Assert.IsTrue(Start.IsDisposed, "the program ends with its game window")
+    End Sub
+
+    <Test>
     Public Sub TheWelcomeScreenPlaysTheMapChosenWithDownAndEnter()
         Dim Listed As List(Of String) = IO.Directory.GetFiles(IO.Path.Combine(Application.StartupPath, "maps")).Where(Function(File) File.EndsWith(".map")).ToList()
         Dim Played As String = Nothing
