@@ -26,11 +26,18 @@ Public Class StartAndMenuTests
         Dim Start As New MainForm
         Start.Show()
         Start.WindowedCheckBox.Checked = True
+        ' Enter plays the first listed map, and the window is closed once its size has replaced the
+        ' welcome screen's, which LoadMap sets last.
+        Dim Welcome As Long
         Every(300, Function()
-                       Keyboard.Keys(KeyCode.Enter) = True
-                       If GameCreaturesObject.UserCharacter1.IsInDemoMode Then Return True
-                       Application.OpenForms.Cast(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
-                       Return False
+                       If GameCreaturesObject.UserCharacter1.IsInDemoMode Then
+                           Welcome = GameMapObject.GameMapWidthDiv16
+                           Keyboard.Keys(KeyCode.Enter) = True
+                       ElseIf Welcome > 0 AndAlso GameMapObject.GameMapWidthDiv16 <> Welcome Then
+                           Application.OpenForms.Cast(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
+                           Return False
+                       End If
+                       Return True
                    End Function)
         Start.PlayButton.PerformClick()
         Assert.IsTrue(GameDisplayObject.GameWindow.IsClosed)
@@ -41,17 +48,30 @@ Public Class StartAndMenuTests
     Public Sub TheWelcomeScreenPlaysTheMapChosenWithDownAndEnter()
         Dim Listed As List(Of String) = IO.Directory.GetFiles(IO.Path.Combine(Application.StartupPath, "maps")).Where(Function(File) File.EndsWith(".map")).ToList()
         Dim Played As String = Nothing
-        Dim Steps As New Queue(Of System.Action)({
-            Sub() Keyboard.Keys(KeyCode.Down) = True,
-            Sub() Keyboard.Keys(KeyCode.Enter) = True,
-            Sub()
+        Dim Welcome As Long
+        Dim Press = Function(Key As KeyCode) As Boolean
+                        Keyboard.Keys(Key) = True
+                        Return True
+                    End Function
+        ' LoadMap lets the window handle its events before it sets the new map's size, so the map
+        ' counts as played once its size has replaced the welcome screen's. ESC is then pressed at
+        ' each step until the welcome screen ends.
+        Dim Steps As New Queue(Of Func(Of Boolean))({
+            Function()
+                If Not GameCreaturesObject.UserCharacter1.IsInDemoMode Then Return False
+                Welcome = GameMapObject.GameMapWidthDiv16
+                Return Press(KeyCode.Down)
+            End Function,
+            Function() Press(KeyCode.Enter),
+            Function()
+                If GameCreaturesObject.UserCharacter1.IsInDemoMode OrElse GameMapObject.GameMapWidthDiv16 = Welcome Then Return False
                 Played = GameMapObject.GameMapWidthDiv16 & "x" & GameMapObject.GameMapHeightDiv16
-                Keyboard.Keys(KeyCode.Escape) = True
-            End Sub,
-            Sub() Keyboard.Keys(KeyCode.Escape) = True})
+                Return True
+            End Function,
+            Function() Not Press(KeyCode.Escape)})
         Every(400, Function()
-                       Steps.Dequeue()()
-                       Return Steps.Count > 0
+                       If Steps.Peek()() Then Steps.Dequeue()
+                       Return True
                    End Function)
         Assert.AreEqual("End", RenderWelcomeScreen())
         Dim Expected As New GameMapClass
