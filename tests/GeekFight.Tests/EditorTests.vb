@@ -84,10 +84,4 @@ Public Class EditorTests
         Next
         Return Found
     End Function
-
-    Private Shared Function Press(key As KeyCode) As Boolean
-        GameInputObject.ResetAllKeyboardKeyState()
-        Keyboard.Keys(key) = True
-        Return True
-    End Function
 End Class

@@ -52,6 +52,13 @@ Public MustInherit Class GameTest
         Return NewBox
     End Function
 
+    ''' <summary>Lets go of every key and presses one; True, so a step can return it.</summary>
+    Protected Shared Function Press(key As KeyCode) As Boolean
+        GameInputObject.ResetAllKeyboardKeyState()
+        Keyboard.Keys(key) = True
+        Return True
+    End Function
+
     ''' <summary>
     ''' Plays one frame of the map: ESC is down, so RenderingSub returns after it, before it reads
     ''' Space.

@@ -49,10 +49,6 @@ Public Class StartAndMenuTests
         Dim Listed As List(Of String) = IO.Directory.GetFiles(IO.Path.Combine(Application.StartupPath, "maps")).Where(Function(File) File.EndsWith(".map")).ToList()
         Dim Played As String = Nothing
         Dim Welcome As Long
-        Dim Press = Function(Key As KeyCode) As Boolean
-                        Keyboard.Keys(Key) = True
-                        Return True
-                    End Function
         ' LoadMap lets the window handle its events before it sets the new map's size, so the map
         ' counts as played once its size has replaced the welcome screen's. ESC is then pressed at
         ' each step until the welcome screen ends.
