@@ -35,8 +35,8 @@ Public Class Action
     Public Overrides Sub RenderCreature()
         ' Triangle pulse with a 2 s period: this falls from 1 to 0 over each second, and even
         ' seconds flip it to rise. At tick 1250 alpha is 0.75; at tick 2250 it is 0.25.
-        Dim Alpha As Double = 1 - (Environment.TickCount Mod 1000) / 1000
-        If Environment.TickCount \ 1000 Mod 2 = 0 Then Alpha = 1 - Alpha
+        Dim Alpha As Double = 1 - ((Environment.TickCount And Integer.MaxValue) Mod 1000) / 1000
+        If (Environment.TickCount And Integer.MaxValue) \ 1000 Mod 2 = 0 Then Alpha = 1 - Alpha
         If Not IsRendered Then Exit Sub
         ' Culling tests only the origin point, so a sprite partly inside the view is skipped once
         ' its origin leaves it.

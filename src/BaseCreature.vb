@@ -381,7 +381,7 @@ EndRightXModify:
 
                         If Collide = True Then
 
-                            AccY = -AccY
+                            If AccY > 0 Then AccY = -AccY
 
                             ColliderExists = True
                             Exit For

@@ -74,7 +74,7 @@ Public Class BatEnemy : Inherits BaseCreature
             ' Gives 0 for the first half of each 2*RndTime cycle and 1 for the second half, e.g.
             ' RndTime 260: tick mod 520 of 0–259 gives 0 and 260–519 gives 1. Stage 2 is reserved
             ' for hanging.
-            RenderStage = (Environment.TickCount Mod RndTimeX2) \ RndTime
+            RenderStage = ((Environment.TickCount And Integer.MaxValue) Mod RndTimeX2) \ RndTime
         End If
 
         If Mode = BatMode.BatModeFly Then

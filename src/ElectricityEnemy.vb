@@ -42,7 +42,7 @@ Public Class ElectricityEnemy : Inherits BaseCreature
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
 
         ' Cycles through 0–15, one step per millisecond of system tick.
-        RenderStage = Environment.TickCount Mod 16
+        RenderStage = (Environment.TickCount And Integer.MaxValue) Mod 16
 
     End Sub
 End Class

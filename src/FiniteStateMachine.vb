@@ -394,5 +394,17 @@ Public Class FiniteStateMachine
 
         End If
 
+        ' The bomb starts at the creature and joins the bomb and creature lists, as the bombs that
+        ' robots lay do. It flies the way the creature faces, Params hundredths of a pixel a step.
+        If action = FiniteStateMachineActionsEnums.FSMA_ShootBouncingBomb Then
+
+            Dim Bomb As New IgnitedEnemyBouncingBomb(OBJ.MapX, OBJ.MapY, Params / 100, 0.1)
+            If OBJ.Direction = CreatueXDirection.LeftDirection Then Bomb.AccX = -Bomb.AccX
+            GameCreaturesObj.DynamiteAndBombList.Add(Bomb)
+            GameCreaturesObj.AllCreatureList.Add(Bomb)
+            CurrentState = nextstate
+
+        End If
+
     End Sub
 End Class

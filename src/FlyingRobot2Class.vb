@@ -122,7 +122,7 @@ Public Class FlyingRobot2Enemy : Inherits BaseCreature
         If AccX > 0 Then Direction = CreatueXDirection.RightDirection
         If AccX < 0 Then Direction = CreatueXDirection.LeftDirection
         ' The frame comes from the clock, one of 0..3, independent of movement or facing.
-        RenderStage = Environment.TickCount Mod 4
+        RenderStage = (Environment.TickCount And Integer.MaxValue) Mod 4
         MyBase.UpdateLocation(Info, UserInput)
 
 
@@ -247,7 +247,7 @@ Public Class FlyingRobot3Enemy : Inherits BaseCreature
 
         If AccX > 0 Then Direction = CreatueXDirection.RightDirection
         If AccX < 0 Then Direction = CreatueXDirection.LeftDirection
-        RenderStage = Environment.TickCount Mod 4
+        RenderStage = (Environment.TickCount And Integer.MaxValue) Mod 4
         'Lay bomb
         If R.Next(0, 2000) > 1995 Then
             ' Rnd() lies in [0, 1), so the third argument 2 - Rnd() * 4 falls in (-2, 2]. The
@@ -317,7 +317,7 @@ Public Class FlyingRobotEnemy : Inherits BaseCreature
     End Sub
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
 
-        RenderStage = Environment.TickCount Mod 4
+        RenderStage = (Environment.TickCount And Integer.MaxValue) Mod 4
 
         If Environment.TickCount - FlyingStartTime > 10000 Then
             ' Every 10 seconds both axes get a new value: R.Next(0, 1000) gives 0..999, so

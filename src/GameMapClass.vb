@@ -167,6 +167,7 @@ Public Class GameMapClass
             ' The bitmap is converted to an AgateLib surface through an in-memory PNG, which keeps
             ' transparency.
             NewBitmap.Save(NewMemStream, System.Drawing.Imaging.ImageFormat.Png)
+            NewBitmap.Dispose()
             Dim NewSurface As New AgateLib.DisplayLib.Surface(New IO.MemoryStream(NewMemStream.GetBuffer))
             If Direction = 0 Then
                 ReturnList.Add(NewSurface)
@@ -177,6 +178,7 @@ Public Class GameMapClass
                 ReturnList.Insert(0, NewSurface)
             End If
         Next
+        OriginalBitmap.Dispose()
         Return ReturnList
     End Function
     ''' <summary>
@@ -196,6 +198,7 @@ Public Class GameMapClass
             Next
             Dim NewMemStream As New System.IO.MemoryStream
             NewBitmap.Save(NewMemStream, System.Drawing.Imaging.ImageFormat.Png)
+            NewBitmap.Dispose()
             Dim NewSurface As New AgateLib.DisplayLib.Surface(New IO.MemoryStream(NewMemStream.GetBuffer))
             If Direction = 0 Then
                 ReturnList.Add(NewSurface)
@@ -203,6 +206,7 @@ Public Class GameMapClass
                 ReturnList.Insert(0, NewSurface)
             End If
         Next
+        OriginalBitmap.Dispose()
         Return ReturnList
     End Function
 
@@ -320,7 +324,7 @@ Public Class GameMapClass
             Next
             Do
                 ' Water is never placed on the bottom row.
-                If HoleY = MapHeight - 1 Then Exit For
+                If HoleY = MapHeight - 1 Then Exit Do
                 For CounterX As Integer = 0 To WaterWidth - 1
                     GameMap(WaterStartX + CounterX, HoleY) = MapBlockType.WaterBlock
                 Next
@@ -438,7 +442,7 @@ Public Class GameMapClass
         ' WaterMotionPosition is a Double used as a list index, so it is rounded to the nearest
         ' Integer (halves go to the even number). For example, 970 ms gives 14.55, which becomes
         ' frame 15. This cycles all 16 water frames once per second.
-        Dim WaterMotionPosition As Double = (System.Environment.TickCount Mod 1000) / 1000 * 15
+        Dim WaterMotionPosition As Double = ((System.Environment.TickCount And Integer.MaxValue) Mod 1000) / 1000 * 15
         ' RenderMap refills the Nothing slots every frame: 3 gets the current water frame, 19 the
         ' street lamp, and 30-33, 35-42 and 44-51 the current frame of the arm animation lists.
         BrickShapes(3) = WaterMotion(WaterMotionPosition)
@@ -456,7 +460,7 @@ Public Class GameMapClass
         BrickShapes(29).RotationAngle = (WaterMotionPosition) / 180 * Math.PI
         ' This range maps to frame 0..31 with one full cycle every 500 ms. For example, 490 ms
         ' gives 30.38, which is frame 30. Every arm list must therefore hold at least 32 surfaces.
-        WaterMotionPosition = (System.Environment.TickCount Mod 500) / 500 * 31
+        WaterMotionPosition = ((System.Environment.TickCount And Integer.MaxValue) Mod 500) / 500 * 31
         BrickShapes(30) = FactoryArmsH(WaterMotionPosition)
         BrickShapes(31) = FactoryArmsH2(WaterMotionPosition)
 
@@ -596,7 +600,7 @@ Public Class GameMapClass
     ''' the eye has not moved in between.
     ''' </summary>
     Sub RenderWaterAndStreetLampInMap()
-        Dim WaterMotionPosition As Double = (System.Environment.TickCount Mod 1000) / 1000 * 15
+        Dim WaterMotionPosition As Double = ((System.Environment.TickCount And Integer.MaxValue) Mod 1000) / 1000 * 15
         BrickShapes(3) = WaterMotion(WaterMotionPosition)
         ViewX1 = GeneralOperations.GameDisplayObject.EyeX - GeneralOperations.GameDisplayObject.MidDisplayX - 16
         ViewX2 = GeneralOperations.GameDisplayObject.EyeX + GeneralOperations.GameDisplayObject.MidDisplayX + 16
@@ -715,8 +719,8 @@ Public Class GameMapClass
     ''' count; and each box as a type byte followed by X and Y. LoadMap reads exactly this order.
     ''' </summary>
     Sub SaveMap(FileName As String, HeroChar1 As BaseCreature, HeroChar2 As BaseCreature, EnemyList As List(Of BaseCreature), BoxList As List(Of Box))
+        Dim MyFileStream As System.IO.FileStream = Nothing
         Try
-            Dim MyFileStream As System.IO.FileStream
             MyFileStream = System.IO.File.Create(FileName)
             ' Map sizes, coordinates and string lengths are written as two bytes, so they must be
             ' in the range 0..65535 or the byte conversion fails. The catch below reports that
@@ -931,6 +935,8 @@ Public Class GameMapClass
             MyFileStream.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            If MyFileStream IsNot Nothing Then MyFileStream.Close()
         End Try
     End Sub
     ''' <summary>
@@ -938,11 +944,11 @@ Public Class GameMapClass
     ''' named like the map with .mp3 are picked up from the same folder.
     ''' </summary>
     Sub LoadMap(FileName As String, RenderProgress As Boolean)
+        Dim MyFileStream As System.IO.FileStream = Nothing
         Try
             ' Existing creatures are cleared before the file is opened.
             GeneralOperations.GameCreaturesObject.ClearAll()
             Dim NewGameMap As MapBlockType(,)
-            Dim MyFileStream As System.IO.FileStream
             MyFileStream = System.IO.File.Open(FileName, IO.FileMode.Open)
             'load mapwidth,height
             Dim MapWidth As Integer = MyFileStream.ReadByte + (MyFileStream.ReadByte * 256)
@@ -1185,9 +1191,9 @@ Public Class GameMapClass
             GameMapHeightDiv16 = GameMap.GetLength(1)
             If System.IO.File.Exists(System.IO.Path.GetDirectoryName(FileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(FileName) & ".jpg") Then
                 Wallpaper.WallpaperImg = New AgateLib.DisplayLib.Surface(System.IO.Path.GetDirectoryName(FileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(FileName) & ".jpg")
-                ' A wallpaper narrower than the display is stretched to the full display size in
-                ' both directions.
-                If Wallpaper.WallpaperImg.DisplayWidth < GeneralOperations.GameDisplayObject.MyDisplayWidth Then
+                ' A wallpaper narrower or shorter than the display is stretched to the full display
+                ' size in both directions.
+                If Wallpaper.WallpaperImg.DisplayWidth < GeneralOperations.GameDisplayObject.MyDisplayWidth Or Wallpaper.WallpaperImg.DisplayHeight < GeneralOperations.GameDisplayObject.MyDisplayHeight Then
                     Wallpaper.WallpaperImg.DisplaySize = New AgateLib.Geometry.Size(GeneralOperations.GameDisplayObject.MyDisplayWidth, GeneralOperations.GameDisplayObject.MyDisplayHeight)
                 End If
                 ' These values hold how far the wallpaper extends past the display, which is its
@@ -1237,6 +1243,8 @@ Public Class GameMapClass
 
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            If MyFileStream IsNot Nothing Then MyFileStream.Close()
         End Try
     End Sub
 End Class

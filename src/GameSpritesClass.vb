@@ -165,8 +165,10 @@ Public Class GameSpritesClass
                 Y1 = Y2
             Next Y
         Next X
+        DrawGraphics.Dispose()
         MemoryBuffer = New MemoryStream
         Electricity.Save(MemoryBuffer, ImageFormat.Png)
+        Electricity.Dispose()
         ' GetBuffer hands over the stream's whole internal array, which can be longer than the PNG
         ' data written into it.
         Return New AgateLib.Sprites.Sprite(New MemoryStream(MemoryBuffer.GetBuffer), 16, 16)

@@ -245,7 +245,7 @@ Public Module GeneralOperations
 
                 ' \ binds before Mod and Mod before +, so blue is 100 plus (ticks \ 100) Mod 150.
                 ' It runs from 100 to 249 in steps of 0.1 s and cycles every 15 s.
-                Splash.Color = AgateLib.Geometry.Color.FromArgb(100, 100, 100 + System.Environment.TickCount \ 100 Mod 150)
+                Splash.Color = AgateLib.Geometry.Color.FromArgb(100, 100, 100 + (System.Environment.TickCount And Integer.MaxValue) \ 100 Mod 150)
                 Splash.DrawText(100, 10, "The Escape")
                 GameTextSufaceObject.Color = Splash.Color
                 GameTextSufaceObject.DrawText(100, 60, "Developed by: melnonix, http://www.dorberix.com")
@@ -311,7 +311,7 @@ Public Module GeneralOperations
                     ' The red pulse is 100 plus (ticks / 20) Mod 155, in floating point. It runs
                     ' from about 100 to 255 and repeats every 3.1 s. The box y matches row index +
                     ' 2, so index 0 is drawn at 202.
-                    AgateLib.DisplayLib.Display.DrawRect(X + 375, (InstructionSelectedMapIndex + 2) * 20 + 160 + 2, 380, 15, AgateLib.Geometry.Color.FromArgb(100 + System.Environment.TickCount / 20 Mod 155, 0, 0))
+                    AgateLib.DisplayLib.Display.DrawRect(X + 375, (InstructionSelectedMapIndex + 2) * 20 + 160 + 2, 380, 15, AgateLib.Geometry.Color.FromArgb(100 + (System.Environment.TickCount And Integer.MaxValue) / 20 Mod 155, 0, 0))
                     ' Comparing with the Old flags moves the selection one step per key press, not
                     ' one step per frame.
                     If GameInputObject.IsUp = True And GameInputObject.OldUp = False Then

@@ -52,8 +52,8 @@ Public Class Info
     Public Overrides Sub RenderCreature()
         ' Alpha falls from 1 to 0 over each second and is flipped on even seconds, so the icon
         ' fades in and out. For example, tick 1250 gives 0.75 and tick 2250 gives 0.25.
-        Dim TempAlpha As Double = 1.0 - (Environment.TickCount Mod 1000) / 1000.0
-        If (Environment.TickCount \ 1000 Mod 2) = 0 Then TempAlpha = 1.0 - TempAlpha
+        Dim TempAlpha As Double = 1.0 - ((Environment.TickCount And Integer.MaxValue) Mod 1000) / 1000.0
+        If ((Environment.TickCount And Integer.MaxValue) \ 1000 Mod 2) = 0 Then TempAlpha = 1.0 - TempAlpha
         ' Nothing is drawn when hidden or when the anchor point is outside the view.
         If Not Me.IsRendered Then
         ElseIf Me.MapX < GeneralOperations.GameMapObject.ViewX1 Or Me.MapX > GeneralOperations.GameMapObject.ViewX2 Or _

@@ -127,7 +127,7 @@ Public Class Robot3Enemy
         FSM.RandomFactor = 30
         ' The start state is 0 or 1 depending on the clock, so robots created at different moments
         ' start in different states.
-        FSM.CurrentState = Environment.TickCount Mod 2
+        FSM.CurrentState = (Environment.TickCount And Integer.MaxValue) Mod 2
 
         'Left or Right
         Me.Direction = CreatueXDirection.RightDirection

@@ -84,7 +84,7 @@ Public Class RobotGenerator : Inherits BaseCreature
             ' RobotName must be non-empty, because length 0 makes Mod throw. Repeating a letter
             ' weights it, e.g. "xxy" picks x about two times in three. Other letters spawn nothing
             ' and leave GenerateRobot set.
-            Dim S As String = RobotName.Substring(Environment.TickCount Mod RobotName.Length, 1)
+            Dim S As String = RobotName.Substring((Environment.TickCount And Integer.MaxValue) Mod RobotName.Length, 1)
             If S = "x" Then
                 GenerateRobot = False
                 ' Each spawn starts at the generator's position and goes into both EnemyList and

@@ -36,7 +36,8 @@ Public Class Smoke : Inherits BaseCreature
         MaxGravity = 0
         SolidBlocks = New List(Of MapBlockType)
         StandOnBlocks = New List(Of MapBlockType)
-        TimeCounter = Environment.TickCount
+        ' Backdated, so the first draw already starts the puff at MapX/MapY.
+        TimeCounter = Environment.TickCount - 501L
         CreatureSprites = GameSpritesObject.SmokeSprite
         CreatureSprites.CurrentFrameIndex = 0
     End Sub

@@ -58,7 +58,7 @@ Public Class Teleport : Inherits BaseCreature
 
     End Sub
     Public Overrides Sub RenderCreature()
-        Dim T As Int64 = Environment.TickCount
+        Dim T As Int64 = (Environment.TickCount And Integer.MaxValue)
         Dim Alpha As Single = (T Mod 1000) / 1000 / 2
         If T \ 1000 Mod 2 = 0 Then
             Alpha = 0.5 - Alpha
@@ -79,7 +79,7 @@ Public Class Teleport : Inherits BaseCreature
         CreatureSprites.RotationAngle = R / 180 * Math.PI
         If DebugRender Then
             Dim S As String = ObjectName & vbLf & TeleportTo
-            If S = "" Then S = "not set"
+            If S = vbLf Then S = "not set"
             ' The size is measured on the first draw and kept, so later name changes reuse the old
             ' box size.
             If MsgBoxWidth = 0 Then

@@ -51,6 +51,31 @@ Public Class PlayTests
     End Sub
 
     <Test>
+    Public Sub AShootRuleFiresABombTheWayTheCreatureFacesAndMovesOn()
+        NewMap()
+        Dim Shooter As StupidEnemy = Place(New StupidEnemy With {.Direction = CreatueXDirection.LeftDirection, .IsStanding = True}, 300, Floor)
+        Dim Machine As New FiniteStateMachine
+        Dim Rule As New FiniteStateMachine.FSMRule
+        Rule.AddNewRule(FiniteStateMachine.FiniteStateMachineInputEnums.FSMI_Random_ON, FiniteStateMachine.FiniteStateMachineActionsEnums.FSMA_ShootBouncingBomb, 1, 300)
+        Rule.AddNewRule(FiniteStateMachine.FiniteStateMachineInputEnums.FSMI_Random_OFF, FiniteStateMachine.FiniteStateMachineActionsEnums.FSMA_ShootBouncingBomb, 1, 300)
+        Machine.RuleList.Add(Rule)
+        Machine.UpdateCreatureAction(Shooter, GameCreaturesObject, GameMapObject, GameRandomNumberObject, GameTimeObject)
+        Assert.AreEqual(1, Machine.CurrentState)
+        Dim Bomb As IgnitedEnemyBouncingBomb = GameCreaturesObject.DynamiteAndBombList.OfType(Of IgnitedEnemyBouncingBomb).Single()
+        Assert.AreEqual({300, Floor, -3}, {Bomb.MapX, Bomb.MapY, Bomb.AccX})
+        Assert.IsTrue(GameCreaturesObject.AllCreatureList.Contains(Bomb))
+    End Sub
+
+    <Test>
+    Public Sub ABouncingObjectWithoutGravityTurnsBackAtTheFloor()
+        NewMap()
+        Dim Ball As New BaseCreature With {.IsAffectedByGravity = False, .MapX = 100, .MapY = Floor, .AccY = 4}
+        Ball.StandOnBlocks.Add(MapBlockType.TreeBranches)
+        Ball.UpdateLocationBase(Nothing, GameInputObject)
+        Assert.AreEqual(-4, Ball.AccY)
+    End Sub
+
+    <Test>
     Public Sub OutOfAirUnderWaterTheHeroDrowns()
         Dim Hero As Hero = NewMap()
         For X As Integer = 4 To 10

@@ -21,18 +21,18 @@ Public Class StartAndMenuTests
         Assert.IsTrue(Start.IsDisposed, "ESC on the welcome screen ends the program")
     End Sub
 
-    <Test>
-    Public Sub ClosingTheGameWindowDuringPlayEndsTheProgram()
+    <TestCase(KeyCode.Enter), TestCase(KeyCode.D1)>
+    Public Sub ClosingTheGameWindowDuringPlayEndsTheProgram(play As KeyCode)
         Dim Start As New MainForm
         Start.Show()
         Start.WindowedCheckBox.Checked = True
-        ' Enter plays the first listed map, and the window is closed once its size has replaced the
-        ' welcome screen's, which LoadMap sets last.
+        ' Enter plays the first listed map and 1 the adventure, and the window is closed once the
+        ' map's size has replaced the welcome screen's, which LoadMap sets last.
         Dim Welcome As Long
         Every(300, Function()
                        If GameCreaturesObject.UserCharacter1.IsInDemoMode Then
                            Welcome = GameMapObject.GameMapWidthDiv16
-                           Keyboard.Keys(KeyCode.Enter) = True
+                           Keyboard.Keys(play) = True
                        ElseIf Welcome > 0 AndAlso GameMapObject.GameMapWidthDiv16 <> Welcome Then
                            Application.OpenForms.Cast(Of Form).Last(Function(Window) Not TypeOf Window Is MainForm).Close()
                            Return False
