@@ -135,12 +135,12 @@ Public Class GameCreaturesClass
         'PushButton to Gate2
         For Each CurButton As BaseCreature In Me.ButtonList
             If (CurButton.CreatureType = CretureTypeEnum.CreatureType_PushButton) Then
-                Dim CurOnOffButton As PushButton = CurButton
+                Dim CurPushButton As PushButton = CurButton
                 For Each CurGate As BaseCreature In Me.GateList
                     If (CurGate.CreatureType = CretureTypeEnum.CreatureType_Gate2) Then
                         Dim CurGate1 As Gate2 = CurGate
-                        If (CurOnOffButton.ObjectToAffact = CurGate1.ObjectName) Then
-                            CurOnOffButton.GatesToAffact.Add(CurGate1)
+                        If (CurPushButton.ObjectToAffact = CurGate1.ObjectName) Then
+                            CurPushButton.GatesToAffact.Add(CurGate1)
                         End If
                     End If
                 Next
@@ -183,11 +183,11 @@ Public Class GameCreaturesClass
                 Dim CurAlarmTrigger As AlarmTrigger = CurButton
                 ' Alarm triggers search EnemyGeneratorList, not GateList, because robot generators
                 ' were sorted there.
-                For Each CurGate As BaseCreature In Me.EnemyGeneratorList
-                    If (CurGate.CreatureType = CretureTypeEnum.CreatureType_RobotGenerator) Then
-                        Dim CurGate1 As RobotGenerator = CurGate
-                        If (CurAlarmTrigger.ObjectToAffact = CurGate1.ObjectName) Then
-                            CurAlarmTrigger.ObjectsToAffact.Add(CurGate1)
+                For Each CurGenerator As BaseCreature In Me.EnemyGeneratorList
+                    If (CurGenerator.CreatureType = CretureTypeEnum.CreatureType_RobotGenerator) Then
+                        Dim CurGenerator1 As RobotGenerator = CurGenerator
+                        If (CurAlarmTrigger.ObjectToAffact = CurGenerator1.ObjectName) Then
+                            CurAlarmTrigger.ObjectsToAffact.Add(CurGenerator1)
                         End If
                     End If
                 Next

@@ -2186,11 +2186,11 @@ Public Module GeneralOperations
 
             If ClickedItem = "load map" Then
 
-                Dim SaveDialog As OpenFileDialog
-                SaveDialog = New OpenFileDialog
-                SaveDialog.Filter = "*.map|*.map"
-                If SaveDialog.ShowDialog = DialogResult.OK = True Then
-                    GameMapObject.LoadMap(SaveDialog.FileName, False)
+                Dim LoadDialog As OpenFileDialog
+                LoadDialog = New OpenFileDialog
+                LoadDialog.Filter = "*.map|*.map"
+                If LoadDialog.ShowDialog = DialogResult.OK = True Then
+                    GameMapObject.LoadMap(LoadDialog.FileName, False)
                     ' The editor draws both characters, so one the map lacks comes back unplaced,
                     ' and neither blinks.
                     If GameCreaturesObject.UserCharacter1 Is Nothing Then GameCreaturesObject.UserCharacter1 = New Hero With {.IsRendered = False}

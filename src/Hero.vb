@@ -226,7 +226,7 @@ Public Class Hero
         Dim SpriteWidth As Integer
         Dim ind As Integer
         Dim ElpasedTime As Long
-        Dim HAT As Integer
+        Dim SwingStep As Integer
         If IsRendered = False Then Exit Sub
         If (Me.MapX < GameMapObject.ViewX1) Or (Me.MapX > GameMapObject.ViewX2) Or (MapY < GameMapObject.ViewY1) Or (MapY > GameMapObject.ViewY2) Then Exit Sub
         If Unaffected > 0 Then
@@ -248,21 +248,21 @@ Public Class Hero
         End If
         If IsUsingAxe = True Then
             ' The swing loops every 250 ms in 62 ms steps, playing frames 0, 1, 2, 1; facing right
-            ' adds 3. At 248 to 249 ms, HAT is 4 and ind stays 0. At 1130 ms elapsed: 130 \ 62 =
-            ' 2, which gives frame 2, or 5 facing right.
+            ' adds 3. At 248 to 249 ms, SwingStep is 4 and ind stays 0. At 1130 ms elapsed:
+            ' 130 \ 62 = 2, which gives frame 2, or 5 facing right.
             ElpasedTime = (System.Environment.TickCount - IsUsingAxeTimeStamp) Mod 250
-            HAT = ElpasedTime \ 62
+            SwingStep = ElpasedTime \ 62
             ind = 0
-            If HAT = 0 Then
+            If SwingStep = 0 Then
                 ind = 0
             End If
-            If HAT = 1 Then
+            If SwingStep = 1 Then
                 ind = 1
             End If
-            If HAT = 2 Then
+            If SwingStep = 2 Then
                 ind = 2
             End If
-            If HAT = 3 Then
+            If SwingStep = 3 Then
                 ind = 1
             End If
             If Direction = CreatueXDirection.RightDirection Then

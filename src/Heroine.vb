@@ -142,8 +142,8 @@ Public Class Heroine
         'is player need to turn control
         If Me.CanSwitchWithOtherPlayer AndAlso AgateLib.InputLib.Keyboard.Keys(AgateLib.InputLib.KeyCode.D4) Then
             If Info IsNot Nothing Then
-                Dim HeroineObject As Hero = CType(Info, Hero)
-                HeroineObject.ControlMode = CreatureControlModeEnum.ControlModePlayer
+                Dim HeroObject As Hero = CType(Info, Hero)
+                HeroObject.ControlMode = CreatureControlModeEnum.ControlModePlayer
                 Me.ControlMode = CreatureControlModeEnum.ControlModeSwithchedToPlayer
             End If
         End If
@@ -194,12 +194,12 @@ Public Class Heroine
     End Sub
 
     Private Sub UpdateLocationByFollow(ByVal Info As Object)
-        Dim HeroineObject As Hero = CType(Info, Hero)
+        Dim HeroObject As Hero = CType(Info, Hero)
         ' She trails 100 history entries behind the hero, wrapping past the start of the queue.
         ' For example, index 30 in a queue of 500 reads entry 430.
-        Dim TempIndex As Long = HeroineObject.HistoryQueueIndex - 100
-        If TempIndex < 0 Then TempIndex += HeroineObject.HistoryQueue.Count
-        Dim HistoryItemInfo As Hero.HistoryItem = HeroineObject.HistoryQueue.Item(TempIndex)
+        Dim TempIndex As Long = HeroObject.HistoryQueueIndex - 100
+        If TempIndex < 0 Then TempIndex += HeroObject.HistoryQueue.Count
+        Dim HistoryItemInfo As Hero.HistoryItem = HeroObject.HistoryQueue.Item(TempIndex)
         Me.MapX = HistoryItemInfo.MapX
         Me.MapY = HistoryItemInfo.MapY
         Me.IsStanding = HistoryItemInfo.IsStanding
@@ -208,11 +208,11 @@ Public Class Heroine
 
     Private Sub UpdateLocationByWaitForPlayer(ByVal Info As Object)
         If Info IsNot Nothing Then
-            Dim HeroineObject As Hero = CType(Info, Hero)
-            If HeroineObject.DoesObjectCollideWithCreature(Me.MapX, Me.MapY, Me.CreatureWidth, Me.CreatureHeight) Then
+            Dim HeroObject As Hero = CType(Info, Hero)
+            If HeroObject.DoesObjectCollideWithCreature(Me.MapX, Me.MapY, Me.CreatureWidth, Me.CreatureHeight) Then
                 Me.ControlMode = CreatureControlModeEnum.ControlModeFollowPlayer
                 'set history queue to overload with own player
-                For Each tmpHistoryItem As Hero.HistoryItem In HeroineObject.HistoryQueue
+                For Each tmpHistoryItem As Hero.HistoryItem In HeroObject.HistoryQueue
                     tmpHistoryItem.MapX = Me.MapX
                     tmpHistoryItem.MapY = Me.MapY
                     tmpHistoryItem.IsStanding = Me.IsStanding
@@ -220,7 +220,7 @@ Public Class Heroine
                 Next
                 ' Swapping is enabled for both characters only once they have met.
                 Me.CanSwitchWithOtherPlayer = True
-                HeroineObject.CanSwitchWithOtherPlayer = True
+                HeroObject.CanSwitchWithOtherPlayer = True
             End If
         End If
     End Sub

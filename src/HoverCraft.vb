@@ -41,10 +41,10 @@ Public Class HoverCraft
     ''' <remarks></remarks>
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
         ' Info must be the Hero, otherwise CType throws.
-        Dim HeroineObject As Hero = CType(Info, Hero)
+        Dim User As Hero = CType(Info, Hero)
         ' Reset every frame, so the craft stops when no key is held or nobody is riding.
         Me.AccX = 0
-        If HeroineObject.IsUsingSpaceCraft AndAlso HeroineObject.CurrentSpaceCraft.Equals(Me) Then
+        If User.IsUsingSpaceCraft AndAlso User.CurrentSpaceCraft.Equals(Me) Then
             If Not GeneralOperations.GameSoundsObject.HovercraftSound.IsPlaying Then
                 GeneralOperations.GameSoundsObject.HovercraftSound.Play()
             End If
@@ -64,30 +64,30 @@ Public Class HoverCraft
                 Me.AccY = -4
             End If
             If UserInput.IsSpace Then
-                ' TmpX ends up as a row index and TmpY as a column. For example, MapY 200 with a
+                ' TmpY is a row index and TmpX a column. For example, MapY 200 with a
                 ' rider height of 32 gives (200 - 66) \ 16 = row 8. Rows 8 to 13 in the craft's
                 ' column are tested.
-                Dim TmpX As Single = Me.MapY - HeroineObject.CreatureHeight - 2 - 32
-                Dim TmpY As Single = Me.MapX
-                TmpX = TmpX \ 16
+                Dim TmpY As Single = Me.MapY - User.CreatureHeight - 2 - 32
+                Dim TmpX As Single = Me.MapX
+                TmpY = TmpY \ 16
 
                 ' If the rows start above the top of the map, Space is ignored and the hero stays
                 ' aboard.
-                If TmpX > 0 Then
-                    TmpY = TmpY \ 16
+                If TmpY > 0 Then
+                    TmpX = TmpX \ 16
                     ' The hero leaves only if none of the six tiles is solid for her.
-                    If HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX)) Or
-                        HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX + 1)) Or
-                        HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX + 2)) Or
-                        HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX + 3)) Or
-                        HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX + 4)) Or
-                        HeroineObject.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpY, TmpX + 5)) Then
+                    If User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY)) Or
+                        User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY + 1)) Or
+                        User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY + 2)) Or
+                        User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY + 3)) Or
+                        User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY + 4)) Or
+                        User.SolidBlocks.Contains(GeneralOperations.GameMapObject.GameMap(TmpX, TmpY + 5)) Then
                     Else
-                        HeroineObject.IsUsingSpaceCraft = False
-                        HeroineObject.MapX = Me.MapX
-                        HeroineObject.MapY = Me.MapY - Me.CreatureHeight - 2
-                        HeroineObject.Direction = Me.Direction
-                        HeroineObject.AccY = -3
+                        User.IsUsingSpaceCraft = False
+                        User.MapX = Me.MapX
+                        User.MapY = Me.MapY - Me.CreatureHeight - 2
+                        User.Direction = Me.Direction
+                        User.AccY = -3
                         ' Space is marked as held in both the current and the previous state.
                         UserInput.IsSpace = True
                         UserInput.OldSpace = True
@@ -100,9 +100,9 @@ Public Class HoverCraft
                 MyBase.UpdateLocation(Info, Nothing)
                 ' While riding, the hero is pinned to the craft. Her Unaffected is refreshed to
                 ' 100 each frame, so it only counts down after she leaves.
-                HeroineObject.MapX = Me.MapX
-                HeroineObject.MapY = Me.MapY
-                HeroineObject.Unaffected = 100
+                User.MapX = Me.MapX
+                User.MapY = Me.MapY
+                User.Unaffected = 100
             End If
         Else
             MyBase.UpdateLocation(Info, Nothing)

@@ -113,12 +113,12 @@ Public Class RobotGenerator : Inherits BaseCreature
                 GCCI.AllCreatureList.Add(RE2)
             ElseIf S = "w" Then
                 GenerateRobot = False
-                Dim RE2 As New Robot3Enemy
-                RE2.MapX = MapX
-                RE2.MapY = MapY
+                Dim RE3 As New Robot3Enemy
+                RE3.MapX = MapX
+                RE3.MapY = MapY
                 Dim GCCI As GameCreaturesClass = CType(Info, GameCreaturesClass)
-                GCCI.EnemyList.Add(RE2)
-                GCCI.AllCreatureList.Add(RE2)
+                GCCI.EnemyList.Add(RE3)
+                GCCI.AllCreatureList.Add(RE3)
             ElseIf S = "v" Then
                 GenerateRobot = False
                 Dim FRE2 As New FlyingRobot2Enemy
@@ -131,18 +131,18 @@ Public Class RobotGenerator : Inherits BaseCreature
                 GenerateRobot = False
                 ' Rnd() is in [0, 1), so the horizontal speed falls in (-2, 2]. Bombs go to
                 ' DynamiteAndBombList instead of EnemyList.
-                Dim FRE2 As New IgnitedEnemyBouncingBomb(CInt(MapX), CInt(MapY), 2 - Rnd() * 4, 0.1)
+                Dim Bomb As New IgnitedEnemyBouncingBomb(CInt(MapX), CInt(MapY), 2 - Rnd() * 4, 0.1)
                 Dim GCCI As GameCreaturesClass = CType(Info, GameCreaturesClass)
-                GCCI.DynamiteAndBombList.Add(FRE2)
-                GCCI.AllCreatureList.Add(FRE2)
+                GCCI.DynamiteAndBombList.Add(Bomb)
+                GCCI.AllCreatureList.Add(Bomb)
             ElseIf S = "t" Then
                 GenerateRobot = False
-                Dim FRE2 As New FlyingRobot3Enemy
-                FRE2.MapX = MapX
-                FRE2.MapY = MapY
+                Dim FRE3 As New FlyingRobot3Enemy
+                FRE3.MapX = MapX
+                FRE3.MapY = MapY
                 Dim GCCI As GameCreaturesClass = CType(Info, GameCreaturesClass)
-                GCCI.EnemyList.Add(FRE2)
-                GCCI.AllCreatureList.Add(FRE2)
+                GCCI.EnemyList.Add(FRE3)
+                GCCI.AllCreatureList.Add(FRE3)
             End If
         End If
 

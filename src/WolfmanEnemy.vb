@@ -65,7 +65,7 @@ Public Class WolfmanEnemy
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
         ' Info has to be a Hero or the cast throws. Info.mapx and Info.mapy are resolved late, on
         ' the Object.
-        Dim Temp As Hero = CType(Info, Hero)
+        Dim MyHero As Hero = CType(Info, Hero)
         Dim IsCloseToHero As Boolean = False
         Dim DistX1 As Single = Info.mapx - Me.MapX
         Dim DistY1 As Single = Info.mapy - Me.MapY
@@ -82,7 +82,7 @@ Public Class WolfmanEnemy
         If IsStanding = True Then
             ' A larger mapY than the hero's is taken as being below him. 901 to 999 pass here, a
             ' 9.9% jump chance per update, against 4 in 1000 (996 to 999) otherwise.
-            If Me.mapY > Temp.mapY And IsCloseToHero = True Then
+            If Me.mapY > MyHero.mapY And IsCloseToHero = True Then
                 If R.Next(0, 1000) > 900 Then
                     Me.AccY = -4
                 End If
@@ -98,7 +98,7 @@ Public Class WolfmanEnemy
             'The side is decided according to the player's location when he is close
             SideCounter = R.Next(1, 100) + 200
             If IsCloseToHero = True Then
-                If MapX < Temp.mapX Then
+                If MapX < MyHero.mapX Then
                     Side = 0
                 Else
                     Side = 1
