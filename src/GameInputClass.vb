@@ -72,10 +72,10 @@ Public Class GameInputClass
     Public OldEnter As Boolean
     Public OldControl As Boolean
     Public OldP As Boolean
-    Public oldA As Boolean
-    Public oldS As Boolean
-    Public oldD As Boolean
-    Public oldF As Boolean
+    Public OldA As Boolean
+    Public OldS As Boolean
+    Public OldD As Boolean
+    Public OldF As Boolean
     Public OldG As Boolean
     Public OldH As Boolean
     Public OldQ As Boolean
@@ -117,10 +117,10 @@ Public Class GameInputClass
         OldEsc = IsESC
         OldControl = IsControl
         OldP = IsP
-        oldA = IsA
-        oldS = IsS
-        oldD = IsD
-        oldF = IsF
+        OldA = IsA
+        OldS = IsS
+        OldD = IsD
+        OldF = IsF
         OldG = IsG
         OldH = IsH
         OldQ = IsQ

@@ -955,7 +955,7 @@ Public Class GameMapClass
             Dim MapHeight As Integer = MyFileStream.ReadByte + (MyFileStream.ReadByte * 256)
             ReDim NewGameMap(MapWidth - 1, MapHeight - 1)
             Dim CounterY As Integer
-            Dim ConterX As Integer
+            Dim CounterX As Integer
             If RenderProgress = True Then
                 AgateLib.DisplayLib.Display.BeginFrame()
                 AgateLib.DisplayLib.Display.Clear(0, 0, 0, 0)
@@ -964,8 +964,8 @@ Public Class GameMapClass
             End If
             'load map data
             For CounterY = 0 To NewGameMap.GetLength(1) - 1
-                For ConterX = 0 To NewGameMap.GetLength(0) - 1
-                    NewGameMap(ConterX, CounterY) = MyFileStream.ReadByte
+                For CounterX = 0 To NewGameMap.GetLength(0) - 1
+                    NewGameMap(CounterX, CounterY) = MyFileStream.ReadByte
                 Next
             Next
             If RenderProgress = True Then

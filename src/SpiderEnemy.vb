@@ -67,10 +67,10 @@ Public Class SpiderEnemy
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
         'Base Net defined
         If BaseNetX = -1 Then
-            BaseNetX = mapX
-            BaseNetY = mapY
-            NextNetX = mapX
-            NextNetY = mapY + 128
+            BaseNetX = MapX
+            BaseNetY = MapY
+            NextNetX = MapX
+            NextNetY = MapY + 128
             DownOrUp = 0
             Timer = Environment.TickCount
         End If
@@ -85,7 +85,7 @@ Public Class SpiderEnemy
                 Timer = Environment.TickCount
                 ' The drop depth is 0 to 127 px below the base, because this only runs while
                 ' resting at the base.
-                NextNetY = mapY + GeneralOperations.GameRandomNumberObject.Next(0, 128)
+                NextNetY = MapY + GeneralOperations.GameRandomNumberObject.Next(0, 128)
             End If
         ElseIf DownOrUp = 1 Then
             Dim DiffMul As Integer = GeneralOperations.GameTimeObject.GameTimeDiff
@@ -93,8 +93,8 @@ Public Class SpiderEnemy
             ' update. Anything larger is capped at 1, so the drop never exceeds 3 px per update.
             If DiffMul > 1 Then DiffMul = 1
 
-            mapY = mapY + 3 * DiffMul
-            If mapY >= NextNetY Then
+            MapY = MapY + 3 * DiffMul
+            If MapY >= NextNetY Then
                 DownOrUp = 2
                 Timer = Environment.TickCount
             End If
@@ -108,8 +108,8 @@ Public Class SpiderEnemy
             If DiffMul > 1 Then DiffMul = 1
 
             ' The climb is 1 px per update, a third of the descent speed.
-            mapY = mapY - 1 * DiffMul
-            If mapY <= BaseNetY Then DownOrUp = 0
+            MapY = MapY - 1 * DiffMul
+            If MapY <= BaseNetY Then DownOrUp = 0
             ' Timer is reset on every climbing update, so the next rest at the base is timed from
             ' arrival.
             Timer = Environment.TickCount

@@ -63,12 +63,11 @@ Public Class WolfmanEnemy
     End Sub
 
     Public Overrides Sub UpdateLocation(ByVal Info As Object, ByVal UserInput As GameInputClass)
-        ' Info has to be a Hero or the cast throws. Info.mapx and Info.mapy are resolved late, on
-        ' the Object.
+        ' Info has to be a Hero or the cast throws.
         Dim MyHero As Hero = CType(Info, Hero)
         Dim IsCloseToHero As Boolean = False
-        Dim DistX1 As Single = Info.mapx - Me.MapX
-        Dim DistY1 As Single = Info.mapy - Me.MapY
+        Dim DistX1 As Single = MyHero.MapX - Me.MapX
+        Dim DistY1 As Single = MyHero.MapY - Me.MapY
         ' Squared distances are compared with 300 * 300 to avoid a square root. For example, dx
         ' 180 and dy 240 give 32400 + 57600 = 90000, which is not below 90000, so exactly 300 px
         ' counts as far.
@@ -80,9 +79,9 @@ Public Class WolfmanEnemy
 
         Dim TmpTickCount As Integer
         If IsStanding = True Then
-            ' A larger mapY than the hero's is taken as being below him. 901 to 999 pass here, a
+            ' A larger MapY than the hero's is taken as being below him. 901 to 999 pass here, a
             ' 9.9% jump chance per update, against 4 in 1000 (996 to 999) otherwise.
-            If Me.mapY > MyHero.mapY And IsCloseToHero = True Then
+            If Me.MapY > MyHero.MapY And IsCloseToHero = True Then
                 If R.Next(0, 1000) > 900 Then
                     Me.AccY = -4
                 End If
@@ -98,7 +97,7 @@ Public Class WolfmanEnemy
             'The side is decided according to the player's location when he is close
             SideCounter = R.Next(1, 100) + 200
             If IsCloseToHero = True Then
-                If MapX < MyHero.mapX Then
+                If MapX < MyHero.MapX Then
                     Side = 0
                 Else
                     Side = 1
