@@ -39,8 +39,8 @@ Public Class Arrow
             AccX = 0
             AccY = -6
         End If
-        HalfWidth = CreatureWidth \ 2 - 0
-        HalfHeight = CreatureHeight \ 2 - 0
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
 
         IsAffectedByGravity = False
         CanBounce = False

@@ -91,7 +91,6 @@ Public Class BaseCreature
         End If
 
 
-        Dim iNewMapX As Integer
         Dim iNewMapY As Integer
         Dim iXWidth As Integer
         Dim iYHeight As Integer
@@ -108,9 +107,9 @@ Public Class BaseCreature
         ' height 16 it checks pixels 49..63, which is tile row 3.
         If AccX < 0 Then
             'leftDirection
-            iXWidth = CInt(NewMapX - HalfWidth)
-            iYHeight = CInt(NewMapY - 1)
-            iNewMapY = CInt(NewMapY - CreatureHeight + 1)
+            iXWidth = NewMapX - HalfWidth
+            iYHeight = NewMapY - 1
+            iNewMapY = NewMapY - CreatureHeight + 1
             TopY = iNewMapY \ 16
             BottomY = iYHeight \ 16
             LeftX = iXWidth \ 16
@@ -141,9 +140,9 @@ EndLeftXModify:
         ElseIf AccX > 0 Then
             'Right Direction
 
-            iXWidth = CInt(NewMapX + HalfWidth)
-            iYHeight = CInt(NewMapY - 1)
-            iNewMapY = CInt(NewMapY - CreatureHeight + 1)
+            iXWidth = NewMapX + HalfWidth
+            iYHeight = NewMapY - 1
+            iNewMapY = NewMapY - CreatureHeight + 1
             TopY = iNewMapY \ 16
             BottomY = iYHeight \ 16
             RightX = iXWidth \ 16
@@ -171,10 +170,10 @@ EndRightXModify:
 
         ' The vertical probe uses the old MapX, so the horizontal result does not shift it.
         ' BottomY is the tile row just under the feet.
-        LeftX = CInt(MapX - HalfWidth)
-        RightX = CInt(MapX + HalfWidth)
-        iNewMapY = CInt(NewMapY - CreatureHeight - 1)
-        BottomY = CInt(NewMapY + 1)
+        LeftX = MapX - HalfWidth
+        RightX = MapX + HalfWidth
+        iNewMapY = NewMapY - CreatureHeight - 1
+        BottomY = NewMapY + 1
 
 
         LeftX = LeftX \ 16
@@ -421,8 +420,8 @@ EndRightXModify:
 
         ' The position is written only here. Every early return above leaves MapX and MapY
         ' unchanged.
-        MapX = CSng(NewMapX)
-        MapY = CSng(NewMapY)
+        MapX = NewMapX
+        MapY = NewMapY
     End Sub
 
     Public Overridable Sub UpdateLocation(ByVal Info As Object, ByVal CreatureControlInput As GameInputClass)
@@ -457,15 +456,15 @@ EndRightXModify:
     Public Function DoesObjectCollideWithCreature(ByVal ObjX As Single, ByVal ObjY As Single, ByVal ObjWidth As Integer, ByVal ObjHeight As Integer) As Boolean
 
 
-        Dim ObjL As Integer = CInt(ObjX - ObjWidth / 2)
-        Dim ObjR As Integer = CInt(ObjX + ObjWidth / 2)
-        Dim ObjT As Integer = CInt(ObjY - ObjHeight / 2)
-        Dim ObjB As Integer = CInt(ObjY + ObjHeight / 2)
+        Dim ObjL As Integer = ObjX - ObjWidth / 2
+        Dim ObjR As Integer = ObjX + ObjWidth / 2
+        Dim ObjT As Integer = ObjY - ObjHeight / 2
+        Dim ObjB As Integer = ObjY + ObjHeight / 2
 
-        Dim CreatureL As Integer = CInt(MapX - CreatureWidth / 2)
-        Dim CreatureR As Integer = CInt(MapX + CreatureWidth / 2)
-        Dim CreatureT As Integer = CInt(MapY - CreatureHeight / 2)
-        Dim CreatureB As Integer = CInt(MapY + CreatureHeight / 2)
+        Dim CreatureL As Integer = MapX - CreatureWidth / 2
+        Dim CreatureR As Integer = MapX + CreatureWidth / 2
+        Dim CreatureT As Integer = MapY - CreatureHeight / 2
+        Dim CreatureB As Integer = MapY + CreatureHeight / 2
 
         ' The last clause catches an object wider than the creature, where neither object edge
         ' lies inside the creature.

@@ -25,8 +25,8 @@ Public Class ElectricityEnemy : Inherits BaseCreature
         RenderStage = 0
         CreatureWidth = 16
         CreatureHeight = 16
-        HalfWidth = CreatureWidth \ 2 - 0
-        HalfHeight = CreatureHeight \ 2 - 0
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
 
         IsAffectedByGravity = False
         CanBounce = False

@@ -198,11 +198,11 @@ Public Class FiniteStateMachine
         Dim Playerdistance1 As Long = 9999999999
         Dim Playerdistance2 As Long = 9999999999
         If GameCreaturesObj.UserCharacter1 IsNot Nothing Then
-            Playerdistance1 = CLng(Math.Abs(Obj.MapX - GameCreaturesObj.UserCharacter1.MapX) + Math.Abs(Obj.MapY - GameCreaturesObj.UserCharacter1.MapY))
+            Playerdistance1 = Math.Abs(Obj.MapX - GameCreaturesObj.UserCharacter1.MapX) + Math.Abs(Obj.MapY - GameCreaturesObj.UserCharacter1.MapY)
         End If
 
         If GameCreaturesObj.UserCharacter2 IsNot Nothing Then
-            Playerdistance2 = CLng(Math.Abs(Obj.MapX - GameCreaturesObj.UserCharacter2.MapX) + Math.Abs(Obj.MapY - GameCreaturesObj.UserCharacter2.MapY))
+            Playerdistance2 = Math.Abs(Obj.MapX - GameCreaturesObj.UserCharacter2.MapX) + Math.Abs(Obj.MapY - GameCreaturesObj.UserCharacter2.MapY)
         End If
 
         ' Only the nearer player by Manhattan distance is tested. On a tie, including when both

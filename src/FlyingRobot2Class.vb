@@ -164,8 +164,8 @@ Public Class FlyingRobot3Enemy : Inherits BaseCreature
         RenderStage = 0
         CreatureWidth = 32
         CreatureHeight = 32
-        HalfWidth = CreatureWidth \ 2 - 0
-        HalfHeight = CreatureHeight \ 2 - 0
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
 
 
         IsAffectedByGravity = False
@@ -474,8 +474,8 @@ Public Class PresistantEnemy : Inherits BaseCreature
         RenderStage = 0
         CreatureWidth = 25
         CreatureHeight = 32
-        HalfWidth = CreatureWidth \ 2 - 0
-        HalfHeight = CreatureHeight \ 2 - 0
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
         IsAffectedByGravity = True
         CanBounce = False
         Gravity = 0.1
@@ -602,8 +602,8 @@ Public Class Robot2Enemy : Inherits BaseCreature
         RenderStage = 0
         CreatureWidth = 32
         CreatureHeight = 32
-        HalfWidth = CreatureWidth \ 2 - 0
-        HalfHeight = CreatureHeight \ 2 - 0
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
         IsAffectedByGravity = True
         CanBounce = False
         Gravity = 0.1

@@ -43,7 +43,7 @@ Public Class GameSoundsClass
         If IsNothing(RobotSound) Then RobotSound = New AgateLib.AudioLib.SoundBuffer(Application.StartupPath & "\audio\robot.wav")
         If IsNothing(AlarmSound) Then AlarmSound = New AgateLib.AudioLib.SoundBuffer(Application.StartupPath & "\audio\alarm.wav")
         If IsNothing(HovercraftSound) Then HovercraftSound = New AgateLib.AudioLib.SoundBuffer(Application.StartupPath & "\audio\hovercraft.wav")
-        Return (True)
+        Return True
     End Function
 
 End Class

@@ -127,7 +127,7 @@ Public Class GameSpritesClass
         ' Built in code rather than read from a file, so each call gives a new random pattern.
         ElectricitySprite = GenerateElectricitySprite()
 
-        Return (True)
+        Return True
     End Function
     ''' <summary>
     ''' Draws a random zigzag on a 256 by 256 bitmap, encodes it as PNG in memory and loads that as

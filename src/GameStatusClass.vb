@@ -41,13 +41,13 @@ Public Class GameStatusClass
 
         ' Fill length is the HP fraction of 100 pixels inside the 101 wide frame, e.g. 30 of 40 HP
         ' gives 75. MaxHP must not be zero, and HP above MaxHP fills past the frame.
-        HPBarWidth = CInt(YourChar.CurrentHP / YourChar.MaxHP * 100)
+        HPBarWidth = YourChar.CurrentHP / YourChar.MaxHP * 100
         AgateLib.DisplayLib.Display.DrawRect(10, 20, 101, 11, AgateLib.Geometry.Color.White)
         AgateLib.DisplayLib.Display.FillRect(11, 21, HPBarWidth, 10, AgateLib.Geometry.Color.Red)
         TextSurface.DrawText(10, 0, "HP")
         ' The air bar shows only while Air is below 30000; 15000 fills 50 pixels.
         If YourChar.Air < 30000 Then
-            x = CInt(YourChar.Air / 30000 * 100)
+            x = YourChar.Air / 30000 * 100
             AgateLib.DisplayLib.Display.DrawRect(130, 20, 101, 11, AgateLib.Geometry.Color.White)
             AgateLib.DisplayLib.Display.FillRect(131, 21, x, 10, AgateLib.Geometry.Color.FromArgb(255, 100, 100, 255))
             TextSurface.DrawText(130, 0, "Air")

@@ -69,10 +69,10 @@ Public Class Gate
             ' This uses the same screen x as the sprite's left edge, moved left by half the box
             ' width. With MapX 500, ViewX1 400, zero shifts and a 44-wide box: 500 - 400 - 32 - 22
             ' = 46.
-            xx = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
+            xx = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
             ' The box's bottom sits 32 px above the sprite top. With MapY 300, ViewY1 200, zero
             ' shifts and a 16-high box: 300 - 200 - 64 - 32 - 16 = -12.
-            yy = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            yy = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
             AgateLib.DisplayLib.Display.DrawRect(xx, yy, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             ' The fill is inset by one pixel so the white outline stays visible behind it.
             AgateLib.DisplayLib.Display.FillRect(xx + 1, yy + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)
@@ -143,8 +143,8 @@ Public Class Gate2
                 MsgBoxWidth = TextSurface.StringDisplayWidth(ObjectName) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(ObjectName) + 4
             End If
-            xx = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
-            yy = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            xx = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
+            yy = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
             AgateLib.DisplayLib.Display.DrawRect(xx, yy, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             AgateLib.DisplayLib.Display.FillRect(xx + 1, yy + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)
             TextSurface.Color = AgateLib.Geometry.Color.FromArgb(255, 255, 255, 255)
@@ -213,8 +213,8 @@ Public Class Gate3
                 MsgBoxWidth = TextSurface.StringDisplayWidth(ObjectName) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(ObjectName) + 4
             End If
-            xx = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
-            yy = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            xx = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
+            yy = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
             AgateLib.DisplayLib.Display.DrawRect(xx, yy, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             AgateLib.DisplayLib.Display.FillRect(xx + 1, yy + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)
             TextSurface.Color = AgateLib.Geometry.Color.FromArgb(255, 255, 255, 255)
@@ -283,8 +283,8 @@ Public Class Gate4
                 MsgBoxWidth = TextSurface.StringDisplayWidth(ObjectName) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(ObjectName) + 4
             End If
-            xx = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
-            yy = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            xx = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
+            yy = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
             AgateLib.DisplayLib.Display.DrawRect(xx, yy, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             AgateLib.DisplayLib.Display.FillRect(xx + 1, yy + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)
             TextSurface.Color = AgateLib.Geometry.Color.FromArgb(255, 255, 255, 255)

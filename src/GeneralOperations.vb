@@ -108,8 +108,6 @@ Public Module GeneralOperations
             'update edit view
             Dim ViewHeight As Integer
             Dim ViewWidth As Integer
-            Dim LateralSpeed As Double = 1
-            Dim VerticalSpeed As Double = 1
             GameDisplayObject.EyeX = 0
             GameTimeObject.UpdateGameTime()
             GameMapObject.LoadMap(Application.StartupPath & "\opening.map", False)
@@ -2176,8 +2174,7 @@ Public Module GeneralOperations
                     Dim SaveDialog As SaveFileDialog
                     SaveDialog = New SaveFileDialog
                     SaveDialog.Filter = "*.map|*.map"
-                    ' This parses as (ShowDialog = DialogResult.OK) = True.
-                    If SaveDialog.ShowDialog = DialogResult.OK = True Then
+                    If SaveDialog.ShowDialog = DialogResult.OK Then
                         GameMapObject.SaveMap(SaveDialog.FileName, GameCreaturesObject.UserCharacter1, GameCreaturesObject.UserCharacter2, GameCreaturesObject.AllCreatureList, GameCreaturesObject.BoxList)
                     End If
                 End If
@@ -2189,7 +2186,7 @@ Public Module GeneralOperations
                 Dim LoadDialog As OpenFileDialog
                 LoadDialog = New OpenFileDialog
                 LoadDialog.Filter = "*.map|*.map"
-                If LoadDialog.ShowDialog = DialogResult.OK = True Then
+                If LoadDialog.ShowDialog = DialogResult.OK Then
                     GameMapObject.LoadMap(LoadDialog.FileName, False)
                     ' The editor draws both characters, so one the map lacks comes back unplaced,
                     ' and neither blinks.
@@ -2524,8 +2521,6 @@ Public Module GeneralOperations
                 End If
 
                 If Text <> "" Then
-                    Dim Direction As Boolean
-                    Direction = False
 
                     Dim Creature As ArrowSource
                     Creature = Nothing

@@ -65,7 +65,7 @@ Public Class Hero
             If CoveredWithWater = True Then
                 ' Air is 30000 ms minus the time spent underwater, and AirCounter restarts
                 ' whenever the hero is out of water. After 31000 ms underwater, Air is -1000.
-                Air = CInt((30000 - (System.Environment.TickCount - AirCounter)))
+                Air = 30000 - (System.Environment.TickCount - AirCounter)
                 ' The 5 HP loss repeats on every update while Air stays at or below 0.
                 If Air <= 0 Then
                     CurrentHP -= 5
@@ -153,7 +153,7 @@ Public Class Hero
                 ' The walking frame depends on position, not time, and steps every 10 px through
                 ' frames 2, 0, 2, 1; facing left adds 4. For MapX 135: 13 Mod 4 = 1, which gives
                 ' frame 0, or 4 when facing left.
-                c = CInt(((MapX \ 10) Mod 4))
+                c = (MapX \ 10) Mod 4
                 If c = 0 Then
                     RenderStage = 2
                 End If

@@ -82,9 +82,9 @@ Public Class PushButton2 : Inherits BaseCreature
                 MsgBoxWidth = TextSurface.StringDisplayWidth(ObjectToAffact) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(ObjectToAffact) + 4
             End If
-            Dim TX As Int64 = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
+            Dim TX As Int64 = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
             ' Places the label 32 px above the sprite's top edge.
-            Dim TY As Int64 = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            Dim TY As Int64 = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
 
             Display.DrawRect(TX, TY, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             Display.FillRect(TX + 1, TY + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)

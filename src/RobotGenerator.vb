@@ -131,7 +131,7 @@ Public Class RobotGenerator : Inherits BaseCreature
                 GenerateRobot = False
                 ' Rnd() is in [0, 1), so the horizontal speed falls in (-2, 2]. Bombs go to
                 ' DynamiteAndBombList instead of EnemyList.
-                Dim Bomb As New IgnitedEnemyBouncingBomb(CInt(MapX), CInt(MapY), 2 - Rnd() * 4, 0.1)
+                Dim Bomb As New IgnitedEnemyBouncingBomb(MapX, MapY, 2 - Rnd() * 4, 0.1)
                 Dim GCCI As GameCreaturesClass = CType(Info, GameCreaturesClass)
                 GCCI.DynamiteAndBombList.Add(Bomb)
                 GCCI.AllCreatureList.Add(Bomb)
@@ -162,8 +162,8 @@ Public Class RobotGenerator : Inherits BaseCreature
                 MsgBoxWidth = TextSurface.StringDisplayWidth(S) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(S) + 4
             End If
-            Dim TX As Int64 = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
-            Dim TY As Int64 = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            Dim TX As Int64 = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
+            Dim TY As Int64 = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
 
             Display.DrawRect(TX, TY, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             Display.FillRect(TX + 1, TY + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)

@@ -127,8 +127,8 @@ Public Class SpiderEnemy
 
         ' MapX is the horizontal centre and MapY the bottom edge, so these offsets give the
         ' sprite's top-left screen corner.
-        Dim RenderX As Long = CLng(MapX - GeneralOperations.GameMapObject.ViewX1 + GeneralOperations.GameMapObject.ViewXShift - HalfWidth + SpriteXShift)
-        Dim RenderY As Long = CLng(MapY - GeneralOperations.GameMapObject.ViewY1 + GeneralOperations.GameMapObject.ViewYShift - CreatureHeight + SpriteYShift)
+        Dim RenderX As Long = MapX - GeneralOperations.GameMapObject.ViewX1 + GeneralOperations.GameMapObject.ViewXShift - HalfWidth + SpriteXShift
+        Dim RenderY As Long = MapY - GeneralOperations.GameMapObject.ViewY1 + GeneralOperations.GameMapObject.ViewYShift - CreatureHeight + SpriteYShift
 
         FromP = New Point(RenderX + HalfWidth - 2, RenderY + HalfHeight)
         ' The thread runs from the spider's centre up to 20 px above the base point on screen. It

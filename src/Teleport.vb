@@ -65,7 +65,7 @@ Public Class Teleport : Inherits BaseCreature
         End If
 
         ' One full turn every 4 s, e.g. T 1000 gives 90 degrees.
-        Dim R As Int64 = CLng((T Mod 4000) / 4000 * 360)
+        Dim R As Int64 = (T Mod 4000) / 4000 * 360
 
         If Not IsRendered Then Return
 
@@ -86,9 +86,9 @@ Public Class Teleport : Inherits BaseCreature
                 MsgBoxWidth = TextSurface.StringDisplayWidth(S) + 4
                 MsgBoxHeight = TextSurface.StringDisplayHeight(S) + 4
             End If
-            Dim TX As Int64 = CLng(MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2)
+            Dim TX As Int64 = MapX - GameMapObject.ViewX1 + GameMapObject.ViewXShift - HalfWidth + SpriteXShift - MsgBoxWidth \ 2
             ' Places the label 32 px above the sprite's top edge.
-            Dim TY As Int64 = CLng(MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight)
+            Dim TY As Int64 = MapY - GameMapObject.ViewY1 + GameMapObject.ViewYShift - CreatureHeight + SpriteYShift - 32 - MsgBoxHeight
 
             Display.DrawRect(TX, TY, MsgBoxWidth, MsgBoxHeight, AgateLib.Geometry.Color.White)
             Display.FillRect(TX + 1, TY + 1, MsgBoxWidth - 1, MsgBoxHeight - 1, AgateLib.Geometry.Color.Black)
